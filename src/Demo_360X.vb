@@ -996,6 +996,24 @@ error_handler:
 
     End Sub
 
+    Private Sub ReadDevSetpoint(ByVal devnum As Integer)
+        Dim setpoint As Double
+        Dim outputEN As Integer
+
+        If sysdev_list(devnum).valid = 0 Then Exit Sub
+
+        Dim devtype As DEVTYPE = sysdev_list(devnum).dev.devtype
+        Dim regnum As Integer = sysdev_list(devnum).dev.type_index
+        Dim status As Integer = C3600_GetOutput(sysid, devtype, regnum, setpoint, outputEN, -1)
+        ' Example: 2.5 A on a current device loads scroll value 25000. init keeps the checkbox
+        ' change from programming the device.
+        If sysdev_list(devnum).dev.setpoint_type = SIGTYPE.AMPS Then setpoint = setpoint * AMP2SCROLL_BAR_RANGE
+        Me(devnum) = setpoint
+        init = init + 1
+        sysdev_list(devnum).cb_outen.Checked = outputEN
+        init = init - 1
+    End Sub
+
     Private Sub TmrScrollIdle_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TmrScrollIdle.Tick
         TmrScrollIdle.Stop()
         ProgramSetpoint(timer_devnum)
