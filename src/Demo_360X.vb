@@ -353,6 +353,17 @@ error_handler:
     End Sub
 
     Private Sub DevEmptyGrid()
+        Dim i As Integer
+        ' The groups are taken off the panel by reference, because CloseSystem and EnableGui have
+        ' already cleared the valid flags.
+        For i = 0 To (DEVLIST_MAX - 1)
+            If sysdev_list(i).Grp IsNot Nothing Then sysdev_list(i).Grp.Dispose()
+            sysdev_list(i).Grp = Nothing
+        Next
+        For i = 0 To CORONA_MAX - 1
+            If corona_list(i).Grp IsNot Nothing Then corona_list(i).Grp.Dispose()
+            corona_list(i).Grp = Nothing
+        Next
     End Sub
 
     Private Sub SysEmptyGrid()
@@ -951,8 +962,7 @@ error_handler:
             sysdev_list(devnum).sb_setpoint.Value = Value
             init = init - 1
             ' For current devices the label shows the value divided back from scroll units.
-            If sysdev_list(devnum).dev.setpoint_type = SIGTYPE.AMPS Then Value = Value / AMP2SCROLL_BAR_RANGE
-            sysdev_list(devnum).LblSetpoint.Text = Value.ToString()
+            sysdev_list(devnum).LblSetpoint.Text = IIf(sysdev_list(devnum).dev.setpoint_type = SIGTYPE.AMPS, Value / AMP2SCROLL_BAR_RANGE, Value).ToString()
         End Set
     End Property
 
