@@ -611,6 +611,8 @@ error_handler:
         ' At the default 100 ms tick, 200 ticks per log line means one line every 20 s.
         sysdev_list(devnum).TicksPerLog = 200
         sysdev_list(devnum).TxtLogfileName = ""
+        ' A new group starts with Log clear, so logging from an earlier open does not go on.
+        sysdev_list(devnum).EnableLog = False
 
         sysdev_list(devnum).Grp.Enabled = True
     End Sub
