@@ -71,6 +71,14 @@ Module Harness
     End Function
 
     ''' <summary>
+    ''' Moves the supply's scroll bar to value and ticks its Output Enable, which programs it.
+    ''' </summary>
+    Sub SwitchOn(ByVal form As Form, ByVal ext As String, ByVal value As Integer)
+        Find(Of HScrollBar)(form, "scrollSetpoint" & ext).Value = value
+        Find(Of CheckBox)(form, "chkOutputEnable" & ext).Checked = True
+    End Sub
+
+    ''' <summary>
     ''' The setpoint that the supply holds; enable gets its output state.
     ''' </summary>
     Function Held(ByVal devtype As DEVTYPE, ByVal index As Integer, Optional ByRef enable As Integer = 0) As Double

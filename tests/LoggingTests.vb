@@ -19,8 +19,7 @@ Public Class LoggingTests
         Dim form As Demo_360X.Demo_360X = OpenForm()
         Dim file As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".log")
         Try
-            Find(Of HScrollBar)(form, "scrollSetpoint_A_0").Value = 2000
-            Find(Of CheckBox)(form, "chkOutputEnable_A_0").Checked = True
+            SwitchOn(form, "_A_0", 2000)
             SetUpLog(form, "_A_0", file, True, "3")
             Assert.True(Find(Of CheckBox)(form, "cb_Log_A_0").Checked)
             Dim ticks As Integer = 0

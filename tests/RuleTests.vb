@@ -6,8 +6,7 @@ Public Class RuleTests
         Try
             Dim shown As New List(Of String)
             AddHandler form.TmrMonitor.Tick, Sub() shown.Add(Find(Of Label)(form, "LblVMeter_A_0").Text)
-            Find(Of HScrollBar)(form, "scrollSetpoint_A_0").Value = 2500
-            Find(Of CheckBox)(form, "chkOutputEnable_A_0").Checked = True
+            SwitchOn(form, "_A_0", 2500)
             Pump(250)
             Assert.Equal("2500", shown(0))
 

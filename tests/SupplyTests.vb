@@ -4,8 +4,7 @@ Public Class SupplyTests
     Public Sub ResetLeavesEverySupplyAtZeroAndOff()
         Dim form As Demo_360X.Demo_360X = OpenForm()
         Try
-            Find(Of HScrollBar)(form, "scrollSetpoint_B_1").Value = 500
-            Find(Of CheckBox)(form, "chkOutputEnable_B_1").Checked = True
+            SwitchOn(form, "_B_1", 500)
             Dim enable As Integer
             Assert.Equal(500, Held(DEVTYPE.BIAS, 1, enable))
             Assert.NotEqual(0, enable)
@@ -57,10 +56,8 @@ Public Class SupplyTests
     Public Sub MetersShowTheReadingsUntilMeterEnableIsCleared()
         Dim form As Demo_360X.Demo_360X = OpenForm()
         Try
-            Find(Of HScrollBar)(form, "scrollSetpoint_A_0").Value = 2500
-            Find(Of CheckBox)(form, "chkOutputEnable_A_0").Checked = True
-            Find(Of HScrollBar)(form, "scrollSetpoint_F_0").Value = 25000
-            Find(Of CheckBox)(form, "chkOutputEnable_F_0").Checked = True
+            SwitchOn(form, "_A_0", 2500)
+            SwitchOn(form, "_F_0", 25000)
             Pump(300)
 
             Dim volts, amps, degc As Double
@@ -86,8 +83,7 @@ Public Class SupplyTests
     Public Sub AnAcceleratorWithOutputOnShowsItsCurrentsChangeOnTheCoronaBar()
         Dim form As Demo_360X.Demo_360X = OpenForm()
         Try
-            Find(Of HScrollBar)(form, "scrollSetpoint_A_0").Value = 100
-            Find(Of CheckBox)(form, "chkOutputEnable_A_0").Checked = True
+            SwitchOn(form, "_A_0", 100)
             Find(Of HScrollBar)(form, "scrollSetpoint_A_1").Value = 100
             Pump(300)
             Assert.InRange(Find(Of ProgressBar)(form, "pb_Corona_A_0").Value, 1, 1000)
@@ -101,14 +97,9 @@ Public Class SupplyTests
     Public Sub OverTemperatureSwitchesTheHotSupplyOffAndBadTextKeepsTheLimit()
         Dim form As Demo_360X.Demo_360X = OpenForm()
         Try
-            Dim filamentOn = Sub()
-                                 Find(Of HScrollBar)(form, "scrollSetpoint_F_0").Value = 25000
-                                 Find(Of CheckBox)(form, "chkOutputEnable_F_0").Checked = True
-                             End Sub
             Dim enable As Integer
-            filamentOn()
-            Find(Of HScrollBar)(form, "scrollSetpoint_A_0").Value = 1000
-            Find(Of CheckBox)(form, "chkOutputEnable_A_0").Checked = True
+            SwitchOn(form, "_F_0", 25000)
+            SwitchOn(form, "_A_0", 1000)
             Dim warning As Func(Of String) = CloseMessage()
             form.cb_ShutdownEn.Checked = True
             Assert.StartsWith("Warning: Only instuments with meters enabled", warning())
@@ -123,7 +114,7 @@ Public Class SupplyTests
             Dim errorText As Func(Of String) = CloseMessage()
             form.TxtMaxTemp.Text = "3o"
             Assert.Equal("Error parsing the decimal number: (3o) ", errorText())
-            filamentOn()
+            SwitchOn(form, "_F_0", 25000)
             Pump(300)
             Assert.False(Find(Of CheckBox)(form, "chkOutputEnable_F_0").Checked)
             Assert.Equal(1000, Held(DEVTYPE.ACCELERATOR, 0, enable))
