@@ -69,9 +69,9 @@ Partial Public Class Demo_360X
         If Len(t) < 7 Then
             LimitText = t
         Else
-            ' Longer text is read back as a number and cut to 7 characters. Example: "12.3456789"
-            ' shows as "12.3456".
-            LimitText = (Val(t) * 1.000001).ToString.Substring(0, 7)
+            ' Longer text is read back as a number, written in plain decimal form and cut to 7
+            ' characters. Example: "12.3456789" shows as "12.3456", "8.1E-16" as "0.00000".
+            LimitText = (Fix(Val(t) * 1.000001 * 100000) / 100000).ToString("0.00000").Substring(0, 7)
         End If
     End Function
 

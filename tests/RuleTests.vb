@@ -58,6 +58,8 @@ Public Class RuleTests
             Assert.Equal("123456", limit("123456"))
             Assert.Equal("12.3456", limit("12.3456789"))
             Assert.Equal("2.00000", limit("1.99999999"))
+            Assert.Equal("0.00000", limit("8.13151629364128E-16"))
+            Assert.Equal("0.00000", limit("-1.55431223447522E-15"))
         End Using
     End Sub
 
