@@ -696,6 +696,7 @@ error_handler:
         Else
             sysdev_list(devnum).EnableLog = False
         End If
+        setup_form.Dispose()
     End Sub
 
     Private Sub LogLine(ByRef txt As String, ByRef FileName As String)
@@ -929,7 +930,8 @@ error_handler:
                     End If
                 End If
 
-                If devcfg.devtype = DEVTYPE.ACCELERATOR And sysdev_list(devnum).cb_outen.Checked Then
+                ' devcfg and the readings are this device's only once its meters were read above.
+                If sysdev_list(devnum).cb_meteren.Checked And devcfg.devtype = DEVTYPE.ACCELERATOR And sysdev_list(devnum).cb_outen.Checked Then
                     If CORONA_BY_VOLTAGE Then 'if up option is V based, the detcoronma function uses a different scele factor 
                         'this hopefully will help as when higher corona levels conduce more voltage than current
                         CoronaLvl = detcorona(sysdev_list(devnum), tempdblV) * 100

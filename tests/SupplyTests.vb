@@ -88,6 +88,15 @@ Public Class SupplyTests
             Pump(300)
             Assert.InRange(Find(Of ProgressBar)(form, "pb_Corona_A_0").Value, 1, 1000)
             Assert.Equal(0, Find(Of ProgressBar)(form, "pb_Corona_A_1").Value)
+
+            ' A supply switched on with its meters off leaves the accelerator's bar as it was.
+            Find(Of HScrollBar)(form, "scrollSetpoint_A_0").Value = 200
+            Pump(300)
+            Dim shown As Integer = Find(Of ProgressBar)(form, "pb_Corona_A_0").Value
+            Find(Of CheckBox)(form, "chkMeterScan_B_0").Checked = False
+            Find(Of CheckBox)(form, "chkOutputEnable_B_0").Checked = True
+            Pump(300)
+            Assert.Equal(shown, Find(Of ProgressBar)(form, "pb_Corona_A_0").Value)
         Finally
             form.Close()
         End Try
