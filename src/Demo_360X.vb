@@ -161,7 +161,7 @@ Partial Public Class Demo_360X
 
     Private Function OpenSystem() As Boolean
 
-        Dim COMputer_port_number As Integer
+        Dim com_port_number As Integer
         Dim strnPort As String
         Dim count, port_num As Integer
         Dim devcfg As New DEV_CONFIG
@@ -175,7 +175,7 @@ Partial Public Class Demo_360X
         Dim fware_str As String = ""
 
         Dim Dll_Ver As String
-        Dim Ned_Ver As String
+        Dim Need_Ver As String
         Dim devaddr_str As String
 
         ' ApiVersion packs the major version in the top 8 bits, the minor in the next 8 and the
@@ -183,20 +183,20 @@ Partial Public Class Demo_360X
         ' exactly, or the open is refused.
         If Not ApiVersion >> 24 = (NEED_DLL_VERSION_MAJOR) Or Not (ApiVersion >> 16 And &HFF) = NEED_DLL_VERSION_MINOR Or Not (ApiVersion And &HFFFF) = NEED_DLL_VERSION_BUILD Then
             Dll_Ver = (ApiVersion >> 24).ToString() + "." + ((ApiVersion >> 16) And &HFF).ToString() + "." + (ApiVersion And &HFFFF).ToString()
-            Ned_Ver = NEED_DLL_VERSION_MAJOR.ToString() + "." + NEED_DLL_VERSION_MINOR.ToString() + "." & NEED_DLL_VERSION_BUILD.ToString()
-            MsgBox("Error. Found c3600.dll Ver " & Dll_Ver & "  Need Ver " & Ned_Ver, vbExclamation, "Error")
+            Need_Ver = NEED_DLL_VERSION_MAJOR.ToString() + "." + NEED_DLL_VERSION_MINOR.ToString() + "." & NEED_DLL_VERSION_BUILD.ToString()
+            MsgBox("Error. Found c3600.dll Ver " & Dll_Ver & "  Need Ver " & Need_Ver, vbExclamation, "Error")
             Return False
         End If
 
         ' Serial port names have the form COMn. The first three characters are dropped and the API
         ' takes a zero-based number, so COM3 becomes 2.
         strnPort = Mid(ComPortList.SelectedItem, 4)
-        COMputer_port_number = Val(strnPort) - 1
+        com_port_number = Val(strnPort) - 1
         port_num = 0
         count = 0
         tabnum = 15
 
-        error_code = C3600_OpenSystem_with_callback(sysid, COMputer_port_number, -1, AddressOf OpenSystem_progress)
+        error_code = C3600_OpenSystem_with_callback(sysid, com_port_number, -1, AddressOf OpenSystem_progress)
 
         If error_code Then GoTo error_handler
 
