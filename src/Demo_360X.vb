@@ -868,8 +868,6 @@ error_handler:
         Dim devnum As Integer
         Dim tempdblI As Double
         Dim tempdblV As Double
-        tempdblV = Nothing
-        tempdblI = Nothing
 
         Dim devcfg As New DEV_CONFIG
         Dim CoronaLvl As Integer
@@ -879,32 +877,32 @@ error_handler:
                 'read and display meters for ACCEL/FILAMENT/GRIDS
                 If sysdev_list(devnum).cb_meteren.Checked Then
                     Dim dblT As Double
+                    Dim intV As Integer
                     Dim intI As Integer
-                    Dim intT As Integer
                     Dim Volts As Double
                     Dim Amps As Double
                     Dim DegC As Double
-                    Dim MilliAmps As Double
+                    Dim ShownCurrent As Double
                     devcfg = sysdev_list(devnum).dev
                     ' Meter channel 0 is voltage, 1 is current and 2 is temperature.
-                    C3600_GetMeter(0, devcfg.devtype, devcfg.type_index, 0, tempdblV, intI, -1)
-                    C3600_GetMeter(0, devcfg.devtype, devcfg.type_index, 1, tempdblI, intT, -1)
-                    C3600_GetMeter(0, devcfg.devtype, devcfg.type_index, 2, dblT, Nothing, -1)  ' degrees C for device
+                    C3600_GetMeter(sysid, devcfg.devtype, devcfg.type_index, 0, tempdblV, intV, -1)
+                    C3600_GetMeter(sysid, devcfg.devtype, devcfg.type_index, 1, tempdblI, intI, -1)
+                    C3600_GetMeter(sysid, devcfg.devtype, devcfg.type_index, 2, dblT, Nothing, -1)  ' degrees C for device
                     Call CalcAverageMeterReadings(devnum, sysdev_list(devnum), tempdblV, tempdblI, dblT, Volts, Amps, DegC)
                     ' Voltage-setpoint devices show their current in microamps (×1,000,000), to
                     ' match the "uA" unit label. Other devices show amps. This same value is what
                     ' gets logged.
                     If sysdev_list(devnum).dev.setpoint_type = SIGTYPE.VOLTS Then
-                        MilliAmps = Amps * 1000000
+                        ShownCurrent = Amps * 1000000
                     Else
-                        MilliAmps = Amps
+                        ShownCurrent = Amps
                     End If
                     sysdev_list(devnum).LblVMeter.Text = LimitText(Volts.ToString)
-                    sysdev_list(devnum).LblIMeter.Text = LimitText(MilliAmps.ToString)
+                    sysdev_list(devnum).LblIMeter.Text = LimitText(ShownCurrent.ToString)
                     sysdev_list(devnum).LblTMeter.Text = LimitText(DegC.ToString)
 
                     If sysdev_list(devnum).EnableLog Then
-                        LogToFile(devnum, Volts, MilliAmps, DegC)
+                        LogToFile(devnum, Volts, ShownCurrent, DegC)
                     Else
                         sysdev_list(devnum).NewLog = True
                         sysdev_list(devnum).tickcnt = 0
