@@ -589,23 +589,22 @@ error_handler:
 
         ' calculate the scroll bar range (hi res or low res) for V or A
         Dim LargeChange As Integer
-        Dim SmallChange As Integer
+        Dim Maximum As Integer
         If sysdev_list(devnum).dev.setpoint_type = SIGTYPE.VOLTS Then
             sysdev_list(devnum).LblIMeterUnits.Text = "uA" 'not very sensible but ...
             ' A WinForms scroll bar can only reach Maximum - LargeChange + 1, so Maximum is raised
             ' by LargeChange - 1. Example: a range max of 30000 V gives LargeChange 300 and
-            ' Maximum 30299, and the top reachable value is 30000. The variable SmallChange holds
-            ' that Maximum. The real SmallChange is 1.
+            ' Maximum 30299, and the top reachable value is 30000.
             LargeChange = sysdev_list(devnum).dev.range(sysdev_list(devnum).dev.setpoint_type).max / 100 'segment scroll bar into 100 pieces
-            SmallChange = sysdev_list(devnum).dev.range(sysdev_list(devnum).dev.setpoint_type).max + LargeChange - 1
+            Maximum = sysdev_list(devnum).dev.range(sysdev_list(devnum).dev.setpoint_type).max + LargeChange - 1
         Else
             sysdev_list(devnum).LblIMeterUnits.Text = "A"
             ' Current setpoints are scaled by AMP2SCROLL_BAR_RANGE, so one scroll step is 0.0001
             ' A. Example: a 5 A range gives LargeChange 500 and Maximum 50499.
             LargeChange = sysdev_list(devnum).dev.range(sysdev_list(devnum).dev.setpoint_type).max * AMP2SCROLL_BAR_RANGE / 100 '//segment scroll bar into 100 pieces
-            SmallChange = sysdev_list(devnum).dev.range(sysdev_list(devnum).dev.setpoint_type).max * AMP2SCROLL_BAR_RANGE + LargeChange - 1
+            Maximum = sysdev_list(devnum).dev.range(sysdev_list(devnum).dev.setpoint_type).max * AMP2SCROLL_BAR_RANGE + LargeChange - 1
         End If
-        sysdev_list(devnum).sb_setpoint.Maximum = SmallChange
+        sysdev_list(devnum).sb_setpoint.Maximum = Maximum
         sysdev_list(devnum).sb_setpoint.LargeChange = LargeChange
         sysdev_list(devnum).sb_setpoint.SmallChange = 1
         ' At the default 100 ms tick, 200 ticks per log line means one line every 20 s.
