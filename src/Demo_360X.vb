@@ -46,7 +46,7 @@ Partial Public Class Demo_360X
     Const CAL_HI_FACTOR As Double = 0.9
     Const CAL_LO_FACTOR As Double = 0.4
     Dim TICK As Integer = 100
-    Dim CORONA_BY_VOLTAGE As Integer = 0    'If this option is V based, det_corona uses a different scale factor
+    Dim CORONA_BY_VOLTAGE As Integer = 0    'If this option is V based, detcorona uses a different scale factor
 
     ''' <summary>
     ''' SavedColor is shared by all buttons. Calls must come in pairs on the same button, true
@@ -163,13 +163,13 @@ Partial Public Class Demo_360X
 
         Dim com_port_number As Integer
         Dim strnPort As String
-        Dim count, port_num As Integer
+        Dim column, slot As Integer
         Dim devcfg As New DEV_CONFIG
         Dim StrExt, group_title, descr_name As String
         Dim error_code As Integer
         Dim x As Integer
         Dim y As Integer
-        Dim data16 As Integer
+        Dim is_valid_devcfg As Integer
         Dim tabnum As Integer
 
         Dim fware_str As String = ""
@@ -192,8 +192,8 @@ Partial Public Class Demo_360X
         ' takes a zero-based number, so COM3 becomes 2.
         strnPort = Mid(ComPortList.SelectedItem, 4)
         com_port_number = Val(strnPort) - 1
-        port_num = 0
-        count = 0
+        slot = 0
+        column = 0
         tabnum = 15
 
         error_code = C3600_OpenSystem_with_callback(sysid, com_port_number, -1, AddressOf OpenSystem_progress)
@@ -205,7 +205,7 @@ Partial Public Class Demo_360X
         SysConfigToGrid()
 
         Dim i As Integer = 0
-        While (C3600_GetDevConfig(sysid, i, devcfg, data16, -1) = 0)     'device opened successfully
+        While (C3600_GetDevConfig(sysid, i, devcfg, is_valid_devcfg, -1) = 0)     'device opened successfully
             ' The device address is shown as three fields: the bits above bit 2, bits 1 to 2, and
             ' bit 0. Example: 13 gives "1.2.1".
             devaddr_str = (devcfg.devaddr >> 3).ToString() + "." + ((devcfg.devaddr >> 1) And 3).ToString() + "." + (devcfg.devaddr And 1).ToString()
@@ -223,16 +223,16 @@ Partial Public Class Demo_360X
                     StrExt = "_A_" & devcfg.type_index
                     group_title = "Accelerator " & devcfg.type_index + 1
                     descr_name = "Voltage to set"
-                    ' Each slot is 92 pixels high and each column 422 pixels wide, with count
-                    ' choosing the column. The corona group sits 48 pixels below the accelerator's
-                    ' own group, and the extra port_num step keeps the next group below it.
-                    x = 6 + count * 422             'compute X control position +/-
-                    y = 70 + port_num * 92 + 48
+                    ' Each slot is 92 pixels high and each column 422 pixels wide. The corona
+                    ' group sits 48 pixels below the accelerator's own group, and the extra slot
+                    ' step keeps the next group below it.
+                    x = 6 + column * 422             'compute X control position +/-
+                    y = 70 + slot * 92 + 48
 
                     AddCoronaGroup(devcfg.type_index, StrExt, x, y, tabnum)
                     tabnum = tabnum + 15
 
-                    port_num = port_num + 1
+                    slot = slot + 1
                 End If
                 If devcfg.devtype = DEVTYPE.BIAS Then
                     sysdev_list(i).valid = 1
@@ -248,22 +248,22 @@ Partial Public Class Demo_360X
                 End If
 
 
-                x = 6 + count * 422
-                y = 70 + port_num * 92
-                AddControlGroup(i, StrExt, group_title, x, y, tabnum, descr_name, data16)
+                x = 6 + column * 422
+                y = 70 + slot * 92
+                AddControlGroup(i, StrExt, group_title, x, y, tabnum, descr_name, is_valid_devcfg)
                 tabnum = tabnum + 15
 
-                port_num = port_num + 1
+                slot = slot + 1
                 ' After every fourth slot the layout changes column. From column 0 it moves to
-                ' column 1 and rewinds port_num by 4 so the rows line up. From column 1 it goes
+                ' column 1 and rewinds slot by 4 so the rows line up. From column 1 it goes
                 ' back to column 0 and continues at row 4. This check runs only after the control
                 ' group's own increment.
-                If port_num Mod 4 = 0 Then
-                    If count = 0 Then
-                        port_num = port_num - 4
-                        count = 1
+                If slot Mod 4 = 0 Then
+                    If column = 0 Then
+                        slot = slot - 4
+                        column = 1
                     Else
-                        count = 0
+                        column = 0
                     End If
                 End If
             End If
@@ -929,7 +929,7 @@ error_handler:
 
                 ' devcfg and the readings are this device's only once its meters were read above.
                 If sysdev_list(devnum).cb_meteren.Checked And devcfg.devtype = DEVTYPE.ACCELERATOR And sysdev_list(devnum).cb_outen.Checked Then
-                    If CORONA_BY_VOLTAGE Then 'if up option is V based, the detcoronma function uses a different scele factor 
+                    If CORONA_BY_VOLTAGE Then 'if up option is V based, the detcorona function uses a different scele factor 
                         'this hopefully will help as when higher corona levels conduce more voltage than current
                         CoronaLvl = detcorona(sysdev_list(devnum), tempdblV) * 100
                     Else
